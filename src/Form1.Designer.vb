@@ -81,7 +81,6 @@ Partial Public Class Form1
         '
         'Form1
         '
-        Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
         Me.ClientSize = New System.Drawing.Size(292, 266)
         Me.Controls.Add(Me.picPad)
         Me.Icon = CType(resources.GetObject("$this.Icon"), System.Drawing.Icon)

@@ -1,6 +1,5 @@
 Module modMain
 
-    Declare Function LoadImage Lib "user32" Alias "LoadImageA" (ByVal hInst As Integer, ByVal lpsz As String, ByVal un1 As Integer, ByVal n1 As Integer, ByVal n2 As Integer, ByVal un2 As Integer) As Integer
     Public Running As Boolean = True
     Private frmMain As New Form1
     Public dsBuffer As DxVBLib.DirectSoundBuffer
@@ -71,14 +70,13 @@ Module modMain
 
     Sub LoadCursor(ByVal CursorFilePath As String)
         Dim hand As Cursor
-        Dim p As IntPtr = New IntPtr(LoadImage(0, CursorFilePath, 2, 0, 0, &H10))
-        hand = New Cursor(p)
+        hand = New Cursor(CursorFilePath)
         frmMain.picPad.Cursor = hand
     End Sub
 
     Sub LoadBack(ByVal BackFilePath As String)
         Dim LoadPic As Image
-        LoadPic = Image.FromFile(BackFilePath)
+        LoadPic = Image.FromStream(IO.File.OpenRead(BackFilePath))
         frmMain.picPad.Image = LoadPic
         System.Windows.Forms.Application.DoEvents()
         With frmMain

@@ -104,11 +104,12 @@ Module modStd
     Public Function GetDir(ByVal Filename As String) As String
         Dim i As Integer, j As Integer
         j = 0
-        ' Leaves j at the last backslash: "C:\a\b.exe" gives "C:\a", with no trailing backslash.
-        ' Filename must contain a backslash, or Left gets -1 and throws.
+        ' Leaves j at the last directory separator ("\" on Windows, "/" under Mono on Linux):
+        ' "C:\a\b.exe" gives "C:\a", with no trailing separator. Filename must contain one, or Left
+        ' gets -1 and throws.
         Do
             j = i
-            i = InStr(j + 1, Filename, "\")
+            i = InStr(j + 1, Filename, IO.Path.DirectorySeparatorChar)
         Loop While i <> 0
         GetDir = Left(Filename, j - 1)
     End Function
