@@ -159,7 +159,7 @@ EH:     MsgBox("ファイルの読み込みに失敗しました。", MsgBoxStyl
         ' FilePut at position 1 overwrites only its own length, so deleting first keeps no tail
         ' from a longer old file.
         If GetFileExistence(GetAppPath() & "\config.bin") = True Then
-            DeleteFile(GetAppPath() & "\config.bin")
+            Kill(GetAppPath() & "\config.bin")
         End If
 
         ConfigNo = FreeFile()
@@ -179,6 +179,10 @@ EH:     MsgBox("ファイルの読み込みに失敗しました。", MsgBoxStyl
         Pitch.nMax = 100000
         Volume.nMin = -3000
         Volume.nMax = 0
+    End Sub
+
+    Private Sub mnuEnd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuEnd.Click
+        Me.Close()
     End Sub
 
     Private Sub Form1_Closed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Closed

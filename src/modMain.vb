@@ -3,7 +3,6 @@ Module modMain
     Public Running As Boolean = True
     Private frmMain As New Form1
     Public dsBuffer As DxVBLib.DirectSoundBuffer
-    Declare Function DeleteFile Lib "kernel32" Alias "DeleteFileA" (ByVal lpFileName As String) As Integer
 
     Public cf As CONFIG
     Public Structure CONFIG

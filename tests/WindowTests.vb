@@ -131,4 +131,21 @@ Public Class WindowTests
         Assert.Equal(cursor, cf.strCursorPath)
         Assert.NotSame(shown, Window().picPad.Cursor)
     End Sub
+
+    <Fact>
+    Public Sub QuittingFromTheMenuEndsTheLoopAndSavesTheChosenPaths()
+        Dim wave As String = Scratch("chosen.wav")
+        IO.File.Copy(Shipped("sine.wav"), wave)
+        IO.File.Delete(ConfigPath)
+        RunMain(Sub() Answer(Usage),
+                Sub() Choose(Window().mnuChangeWave, wave), AddressOf Accept,
+                Sub()
+                    Window().mnuEnd.PerformClick()
+                    Assert.False(Running)
+                End Sub)
+        Dim settings As CONFIG = Saved()
+        Assert.Equal(wave, settings.strWavePath)
+        ' Each path is saved behind its 2-byte length; the longer defaults leave no tail.
+        Assert.Equal(6L + Len(settings.strWavePath & settings.strBackPath & settings.strCursorPath), FileLen(ConfigPath))
+    End Sub
 End Class
