@@ -1,3 +1,5 @@
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>Ways for the tests to start the program, act on it as a user would and hear what the
 ''' DirectSound stand-in would play.</summary>
 Module Helpers
@@ -12,8 +14,8 @@ Module Helpers
     ''' <summary>
     ''' Starts modMain.Main as a new start of the program would, with a new window, and takes the
     ''' steps one a tick of a Timer on its message loop, once the window shows: a step runs when none
-    ''' is running, or when a modal dialog waits for an answer. Main's loop is ended once the steps
-    ''' are done, or after a step fails, with the dialogs that show closed.
+    ''' is running, or when a modal dialog waits for an answer. Once the steps are done, or one
+    ''' fails, the dialogs that show are closed and Main's loop is ended.
     ''' </summary>
     Sub RunMain(ByVal ParamArray steps() As Action)
         MainForm.SetValue(Nothing, New Form1())
@@ -27,14 +29,9 @@ Module Helpers
         Dim ticker As New Timer() With {.Interval = 250}
         AddHandler ticker.Tick,
             Sub()
-                If failure IsNot Nothing Then
-                    If Dialog() IsNot Nothing Then Dialog().Close()
-                    Running = False
-                ElseIf Not posted AndAlso Window().Visible AndAlso (busy = 0 OrElse Dialog() IsNot Nothing) Then
-                    If pending.Count = 0 Then
-                        Running = busy > 0
-                        Exit Sub
-                    End If
+                If posted OrElse Not Window().Visible Then Exit Sub
+                If failure Is Nothing AndAlso pending.Count > 0 Then
+                    If busy > 0 AndAlso Dialog() Is Nothing Then Exit Sub
                     ' Posted, so that the Timer ticks on while the step waits in a dialog.
                     Dim [step] As Action = pending.Dequeue()
                     posted = True
@@ -49,6 +46,10 @@ Module Helpers
                             End Try
                             busy -= 1
                         End Sub))
+                Else
+                    If failure Is Nothing AndAlso Dialog() IsNot Nothing Then failure = New InvalidOperationException("No step answers " & Dialog().Text)
+                    If Dialog() IsNot Nothing Then Dialog().Close()
+                    Running = False
                 End If
             End Sub
         ticker.Start()

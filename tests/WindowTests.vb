@@ -3,6 +3,19 @@ Public Class WindowTests
     Const Failure As String = "ソフトテルミン"
 
     <Fact>
+    Public Sub MouseMovesOnThePadSetPitchAndVolume()
+        IO.File.Delete(ConfigPath)
+        Dim heard As String = ""
+        RunMain(Sub() Answer(Usage),
+                Sub()
+                    Window().ClientSize = New Size(192, 144)
+                    heard = Listen(Sub() Raise(Window().picPad, "OnMouseMove", New MouseEventArgs(MouseButtons.None, 0, 96, 72, 0)))
+                End Sub)
+        Assert.Contains("DirectSound: frequency 50050 Hz", heard)
+        Assert.Contains("DirectSound: volume -1500", heard)
+    End Sub
+
+    <Fact>
     Public Sub FirstStartSavesTheDefaultsTakesThePictureSizeAndStartsSilent()
         IO.File.Delete(ConfigPath)
         Dim size As Size
