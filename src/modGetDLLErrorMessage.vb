@@ -7,22 +7,23 @@ Module modGetDLLErrorMessage
         Dim cCount As Byte()
         Dim cFlags As Integer
         Dim iSource As Integer
+        Dim nError As Integer = GetLastError()
         ' This is 1024 bytes, matching the &H400 size passed to FormatMessage.
         ReDim cCount(&H3FF)
         ' FORMAT_MESSAGE_FROM_SYSTEM (&H1000) plus FORMAT_MESSAGE_IGNORE_INSERTS (&H200).
         cFlags = &H1200
         iSource = 0
-        FormatMessage(cFlags, iSource, GetLastError(), 0&, cCount(0), &H400, 0&)
-        Return "error no." & GetLastError() & vbCr & ByteArrayToString(cCount)
+        FormatMessage(cFlags, iSource, nError, 0&, cCount(0), &H400, 0&)
+        Return "error no." & nError & vbCr & ByteArrayToString(cCount)
     End Function
 
     Private Function ByteArrayToString(ByVal ByteArray() As Byte) As String
         Dim I As Integer
         Dim StrBuf As String = ""
         For I = LBound(ByteArray) To UBound(ByteArray)
-            ' A byte from &H80 to &H9F is taken as the first of a two-byte character and joined
-            ' with the next byte.
-            If ((ByteArray(I) And &HF0) = &H80 Or (ByteArray(I) And &HF0) = &H90) Then
+            ' A byte from &H80 to &H9F or from &HE0 up is taken as the first of a two-byte
+            ' character and joined with the next byte.
+            If ((ByteArray(I) And &HF0) = &H80 Or (ByteArray(I) And &HF0) = &H90 Or ByteArray(I) >= &HE0) Then
                 StrBuf = StrBuf & Chr(UShortToSShort(ByteArray(I) * &H100 + ByteArray(I + 1)))
                 I = I + 1
             Else

@@ -75,7 +75,8 @@ Module modMain
 
     Sub LoadBack(ByVal BackFilePath As String)
         Dim LoadPic As Image
-        LoadPic = Image.FromStream(IO.File.OpenRead(BackFilePath))
+        LoadPic = Image.FromStream(New IO.MemoryStream(IO.File.ReadAllBytes(BackFilePath)))
+        If Not frmMain.picPad.Image Is Nothing Then frmMain.picPad.Image.Dispose()
         frmMain.picPad.Image = LoadPic
         System.Windows.Forms.Application.DoEvents()
         With frmMain

@@ -21,8 +21,9 @@ Module modStd
         rngW = SrcPic.Width
         DestPic.Height = rngH
         DestPic.Width = rngW
-        SrcDc = SrcPic.CreateGraphics.GetHdc.ToInt32
-        DestDc = DestPic.CreateGraphics.GetHdc.ToInt32
+        Dim SrcG As Graphics = SrcPic.CreateGraphics, DestG As Graphics = DestPic.CreateGraphics
+        SrcDc = SrcG.GetHdc.ToInt32
+        DestDc = DestG.GetHdc.ToInt32
         If ColorKey = -1 Then ColorKey = GetPixel(SrcDc, 0, 0)
         Dim nRtn As Integer
         For x = 0 To rngW - 1
@@ -31,6 +32,10 @@ Module modStd
                 If i <> ColorKey Then nRtn = SetPixel(DestDc, x, y, i)
             Next y
         Next x
+        SrcG.ReleaseHdc()
+        DestG.ReleaseHdc()
+        SrcG.Dispose()
+        DestG.Dispose()
     End Sub
     ''' <summary>
     ''' -1 as an ARGB value is opaque white, so opaque white can never be passed as an explicit key.
@@ -42,8 +47,6 @@ Module modStd
         DestPic.Height = rngH
         DestPic.Width = rngW
         Dim SrcB As Bitmap, DestB As Bitmap
-        ' The loops use the control's size, so SrcB.GetPixel throws if the image is smaller than
-        ' SrcPic.
         SrcB = New Bitmap(SrcPic.Image)
         ' A new Bitmap starts fully transparent, so skipped key pixels come out transparent.
         DestB = New Bitmap(rngW, rngH)
@@ -54,12 +57,14 @@ Module modStd
             RGB = Color.FromArgb(ColorKey)
         End If
         Dim S As Color
-        For x = 0 To rngW - 1
-            For y = 0 To rngH - 1
+        ' The loops stop at the image's edge where SrcPic is larger, leaving the rest transparent.
+        For x = 0 To Math.Min(rngW, SrcB.Width) - 1
+            For y = 0 To Math.Min(rngH, SrcB.Height) - 1
                 S = SrcB.GetPixel(x, y)
                 If S.ToArgb <> RGB.ToArgb Then DestB.SetPixel(x, y, S)
             Next y
         Next x
+        SrcB.Dispose()
         DestPic.Image = DestB
     End Sub
 
@@ -80,9 +85,10 @@ Module modStd
 
     Public Function GetExt(ByVal filepath As String) As String
         Dim i As Integer
-        ' Splits at the first dot: "a.b.txt" gives "b.txt". With no dot, i is 0 and the whole name
-        ' comes back lowercased.
-        i = InStr(1, filepath, ".")
+        ' Splits at the last dot: "a.b.txt" gives "txt". With no dot, or one only in a folder's
+        ' name, i is 0 and the whole name comes back lowercased.
+        i = InStrRev(filepath, ".")
+        If i < InStrRev(filepath, IO.Path.DirectorySeparatorChar) Then i = 0
         GetExt = StrConv(Right(filepath, Len(filepath) - i), VbStrConv.Lowercase)
     End Function
 
@@ -91,8 +97,9 @@ Module modStd
         If Filename = "" Then
             RemoveExt = ""
         Else
-            ' Also cuts at the first dot: "a.b.txt" gives "a".
-            i = InStr(1, Filename, ".")
+            ' Also cuts at the last dot: "a.b.txt" gives "a.b". A dot in a folder's name is not cut.
+            i = InStrRev(Filename, ".")
+            If i < InStrRev(Filename, IO.Path.DirectorySeparatorChar) Then i = 0
             If i = 0 Then
                 RemoveExt = Filename
             Else

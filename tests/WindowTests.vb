@@ -113,8 +113,12 @@ Public Class WindowTests
         End Using
         IO.File.Copy(picture, gif)
         IO.File.WriteAllText(notes, "not a picture")
+        Dim replaced As Image = Nothing
         RunMain(Sub() Answer(Usage),
-                Sub() Choose(Window().mnuChangeBack, picture), AddressOf Accept,
+                Sub()
+                    replaced = Window().picPad.Image
+                    Choose(Window().mnuChangeBack, picture)
+                End Sub, AddressOf Accept,
                 Sub()
                     Assert.Equal(New Size(120, 90), Window().Size)
                     Choose(Window().mnuChangeBack, gif)
@@ -122,6 +126,7 @@ Public Class WindowTests
                 Sub() Choose(Window().mnuChangeBack, notes), AddressOf Accept, Sub() Answer(Failure))
         Assert.Equal(picture, cf.strBackPath)
         Assert.Equal(New Size(120, 90), Window().picPad.Image.Size)
+        Assert.Throws(Of ArgumentException)(Function() replaced.Width)
     End Sub
 
     <Fact>
