@@ -46,7 +46,7 @@ Module modMain
         MsgBox("ウィンドウを左クリックでON/OFF。" & vbCr & "右クリックでメニュー表示。" & vbCr & "ウィンドウのサイズも変更可能です。", MsgBoxStyle.Information, "使い方")
         ' -10000 is DirectSound's minimum volume, so playback starts inaudible.
         dsBuffer.SetVolume(-10000&)
-        dsBuffer.Play(1)
+        dsBuffer.Play(DxVBLib.CONST_DSBPLAYFLAGS.DSBPLAY_LOOPING)
         Application.DoEvents()
 
         ' This loop keeps messages flowing; Main, and with it the program, ends only once Running
