@@ -25,11 +25,10 @@ Module modStd
         SrcDc = SrcG.GetHdc.ToInt32
         DestDc = DestG.GetHdc.ToInt32
         If ColorKey = -1 Then ColorKey = GetPixel(SrcDc, 0, 0)
-        Dim nRtn As Integer
         For x = 0 To rngW - 1
             For y = 0 To rngH - 1
                 i = GetPixel(SrcDc, x, y)
-                If i <> ColorKey Then nRtn = SetPixel(DestDc, x, y, i)
+                If i <> ColorKey Then SetPixel(DestDc, x, y, i)
             Next y
         Next x
         SrcG.ReleaseHdc()
@@ -41,7 +40,7 @@ Module modStd
     ''' -1 as an ARGB value is opaque white, so opaque white can never be passed as an explicit key.
     ''' </summary>
     Public Sub ColorKeyTrans2(ByVal SrcPic As PictureBox, ByVal DestPic As PictureBox, Optional ByVal ColorKey As Integer = -1)
-        Dim i As Integer, x As Integer, y As Integer, rngH As Integer, rngW As Integer
+        Dim x As Integer, y As Integer, rngH As Integer, rngW As Integer
         rngH = SrcPic.Height
         rngW = SrcPic.Width
         DestPic.Height = rngH
