@@ -4,17 +4,17 @@ Module modGetDLLErrorMessage
     Private Declare Function FormatMessage Lib "kernel32" Alias "FormatMessageA" (ByVal dwFlags As Integer, ByRef lpSource As Integer, ByVal dwMessageId As Integer, ByVal dwLanguageId As Integer, ByRef lpBuffer As Byte, ByVal nSize As Integer, ByVal Arguments As Integer) As Integer
 
     Public Function GetDLLErrorMessage() As String
-        Dim cCount As Byte()
+        Dim cBuffer As Byte()
         Dim cFlags As Integer
         Dim iSource As Integer
         Dim nError As Integer = GetLastError()
         ' This is 1024 bytes, matching the &H400 size passed to FormatMessage.
-        ReDim cCount(&H3FF)
+        ReDim cBuffer(&H3FF)
         ' FORMAT_MESSAGE_FROM_SYSTEM (&H1000) plus FORMAT_MESSAGE_IGNORE_INSERTS (&H200).
         cFlags = &H1200
         iSource = 0
-        FormatMessage(cFlags, iSource, nError, 0&, cCount(0), &H400, 0&)
-        Return "error no." & nError & vbCr & ByteArrayToString(cCount)
+        FormatMessage(cFlags, iSource, nError, 0&, cBuffer(0), &H400, 0&)
+        Return "error no." & nError & vbCr & ByteArrayToString(cBuffer)
     End Function
 
     Private Function ByteArrayToString(ByVal ByteArray() As Byte) As String
