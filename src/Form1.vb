@@ -55,7 +55,7 @@ Public Class Form1
         dsBuffer.SetFrequency(CInt((e.X / picPad.Width) * (Pitch.nMax - Pitch.nMin) + Pitch.nMin))
         ' Volume is 0 (full) at the top and falls to Volume.nMin at the bottom; at y = 72 of 144
         ' this is -1500.
-        dsBuffer.SetVolume(CInt(e.Y ^ 1 / picPad.Height ^ 1 * CDbl(Volume.nMin)))
+        dsBuffer.SetVolume(CInt(e.Y / picPad.Height * Volume.nMin))
     End Sub
 
     Private Sub picPad_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles picPad.MouseDown
