@@ -130,9 +130,9 @@ Module modStd
         GetFileExistence = False
         i = 0
         Do
-            ' Tries every attribute mask from 0 to 31 except those with 8, so hidden, system and
-            ' folder matches also count as existing.
-            If (i And 8&) <> 8& AndAlso Dir(FullPath, i) <> "" Then
+            ' Tries every attribute mask from 0 to 31 except those with Volume, so hidden, system
+            ' and folder matches also count as existing.
+            If (i And FileAttribute.Volume) <> FileAttribute.Volume AndAlso Dir(FullPath, i) <> "" Then
                 GetFileExistence = True
             End If
             i = i + 1
