@@ -27,7 +27,7 @@ Partial Public Class Form1
     Friend WithEvents mnuChangeBack As System.Windows.Forms.MenuItem
     Friend WithEvents MenuItem2 As System.Windows.Forms.MenuItem
     Friend WithEvents mnuEnd As System.Windows.Forms.MenuItem
-    Friend WithEvents mnuChangeCusor As System.Windows.Forms.MenuItem
+    Friend WithEvents mnuChangeCursor As System.Windows.Forms.MenuItem
     <System.Diagnostics.DebuggerStepThrough()> Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(Form1))
         Me.picPad = New System.Windows.Forms.PictureBox()
@@ -35,7 +35,7 @@ Partial Public Class Form1
         Me.ContextMenu1 = New System.Windows.Forms.ContextMenu()
         Me.mnuChangeWave = New System.Windows.Forms.MenuItem()
         Me.mnuChangeBack = New System.Windows.Forms.MenuItem()
-        Me.mnuChangeCusor = New System.Windows.Forms.MenuItem()
+        Me.mnuChangeCursor = New System.Windows.Forms.MenuItem()
         Me.MenuItem2 = New System.Windows.Forms.MenuItem()
         Me.mnuEnd = New System.Windows.Forms.MenuItem()
         CType(Me.picPad, System.ComponentModel.ISupportInitialize).BeginInit()
@@ -52,7 +52,7 @@ Partial Public Class Form1
         '
         'ContextMenu1
         '
-        Me.ContextMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuChangeWave, Me.mnuChangeBack, Me.mnuChangeCusor, Me.MenuItem2, Me.mnuEnd})
+        Me.ContextMenu1.MenuItems.AddRange(New System.Windows.Forms.MenuItem() {Me.mnuChangeWave, Me.mnuChangeBack, Me.mnuChangeCursor, Me.MenuItem2, Me.mnuEnd})
         '
         'mnuChangeWave
         '
@@ -64,10 +64,10 @@ Partial Public Class Form1
         Me.mnuChangeBack.Index = 1
         Me.mnuChangeBack.Text = "背景の変更(&B)"
         '
-        'mnuChangeCusor
+        'mnuChangeCursor
         '
-        Me.mnuChangeCusor.Index = 2
-        Me.mnuChangeCusor.Text = "カーソルの変更(&C)"
+        Me.mnuChangeCursor.Index = 2
+        Me.mnuChangeCursor.Text = "カーソルの変更(&C)"
         '
         'MenuItem2
         '

@@ -129,7 +129,7 @@ EH:     MsgBox("ファイルの読み込みに失敗しました。", MsgBoxStyl
         End If
     End Sub
 
-    Private Sub mnuChangeCursur_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuChangeCusor.Click
+    Private Sub mnuChangeCursor_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuChangeCursor.Click
         dsBuffer.Stop()
 
         cdlOF.Filter = "カーソルファイル(*.cur)|*.cur|すべてのファイル(*.*)|*.*"

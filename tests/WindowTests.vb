@@ -139,12 +139,12 @@ Public Class WindowTests
         RunMain(Sub() Answer(Usage),
                 Sub()
                     shown = Window().picPad.Cursor
-                    Choose(Window().mnuChangeCusor, cursor)
+                    Choose(Window().mnuChangeCursor, cursor)
                 End Sub, AddressOf Accept,
                 Sub()
                     Assert.NotSame(shown, Window().picPad.Cursor)
                     shown = Window().picPad.Cursor
-                    Choose(Window().mnuChangeCusor, notes)
+                    Choose(Window().mnuChangeCursor, notes)
                 End Sub, AddressOf Accept, Sub() Answer(Failure))
         Assert.Equal(cursor, cf.strCursorPath)
         Assert.NotSame(shown, Window().picPad.Cursor)
